@@ -6,22 +6,30 @@ Public Class BusquedaTests
         Return Forma.chkLista.Items.Cast(Of String)().ToArray()
     End Function
 
-    ' Types the value, presses Buscar and waits for the search to end.
-    Private Shared Sub Busca(ByVal Forma As BuscaElemento.Main, ByVal Valor As String)
+    ' Types the text into the box and presses the button; with a worker, waits for it to end.
+    Private Shared Sub Pulsa(ByVal Forma As BuscaElemento.Main, ByVal Caja As TextBox, ByVal Texto As String, ByVal Boton As Button,
+                             Optional ByVal Trabajador As ComponentModel.BackgroundWorker = Nothing)
         Ventana.EnVentana(Forma, Sub()
-                                     Forma.txtBusqueda.Text = Valor
-                                     Forma.btnBuscar.PerformClick()
+                                     Caja.Text = Texto
+                                     Boton.PerformClick()
                                  End Sub)
-        Ventana.Espera(Forma, Function() Not Forma.BackgroundWorker.IsBusy)
+        If Trabajador IsNot Nothing Then Ventana.Espera(Forma, Function() Not Trabajador.IsBusy)
     End Sub
 
-    ' Puts the query into the box, presses Ejecutar and waits for it to end.
+    Private Shared Sub Busca(ByVal Forma As BuscaElemento.Main, ByVal Valor As String)
+        Pulsa(Forma, Forma.txtBusqueda, Valor, Forma.btnBuscar, Forma.BackgroundWorker)
+    End Sub
+
     Private Shared Sub Ejecuta(ByVal Forma As BuscaElemento.Main, ByVal Query As String)
-        Ventana.EnVentana(Forma, Sub()
-                                     Forma.txtquery.Text = Query
-                                     Forma.btnQuery.PerformClick()
-                                 End Sub)
-        Ventana.Espera(Forma, Function() Not Forma.BackgroundWorkerSQL.IsBusy)
+        Pulsa(Forma, Forma.txtquery, Query, Forma.btnQuery, Forma.BackgroundWorkerSQL)
+    End Sub
+
+    ' The search has ended and the buttons stand as before it.
+    Private Shared Sub Terminada(ByVal Forma As BuscaElemento.Main)
+        Assert.EndsWith("Operación Terminada.......", Forma.txtResultado.Text)
+        Assert.True(Forma.btnBuscar.Enabled)
+        Assert.Equal("Buscar", Forma.btnBuscar.Text)
+        Assert.False(Forma.btnCancelar.Enabled)
     End Sub
 
     <Fact>
@@ -30,10 +38,8 @@ Public Class BusquedaTests
         Try
             Busca(Forma, "an")
             Assert.Equal({"bd.dbo.clientes.nombre", "bd.dbo.proveedores.contacto", "bd.dbo.vista_clientes.nombre"}, Entradas(Forma))
-            Assert.EndsWith("Operación Terminada.......", Forma.txtResultado.Text)
             Assert.Equal(100, Forma.ProgressBar.Value)
-            Assert.True(Forma.btnBuscar.Enabled)
-            Assert.False(Forma.btnCancelar.Enabled)
+            Terminada(Forma)
         Finally
             Ventana.Cerrar(Forma)
         End Try
@@ -49,10 +55,7 @@ Public Class BusquedaTests
         File.WriteAllText(Script, Texto.ToString())
         Dim Forma = Ventana.Abrir(Ventana.Sustituto(Script))
         Try
-            Ventana.EnVentana(Forma, Sub()
-                                         Forma.txtBusqueda.Text = "x"
-                                         Forma.btnBuscar.PerformClick()
-                                     End Sub)
+            Pulsa(Forma, Forma.txtBusqueda, "x", Forma.btnBuscar)
             Ventana.Espera(Forma, Function() Forma.chkLista.Items.Count > 0)
             Ventana.EnVentana(Forma, Sub() Forma.btnCancelar.PerformClick())
             Ventana.Espera(Forma, Function() Not Forma.BackgroundWorker.IsBusy)
@@ -110,10 +113,7 @@ Public Class BusquedaTests
         Try
             Busca(Forma, "an")
             Assert.Empty(Entradas(Forma))
-            Assert.EndsWith("Operación Terminada.......", Forma.txtResultado.Text)
-            Assert.True(Forma.btnBuscar.Enabled)
-            Assert.Equal("Buscar", Forma.btnBuscar.Text)
-            Assert.False(Forma.btnCancelar.Enabled)
+            Terminada(Forma)
         Finally
             Ventana.Cerrar(Forma)
         End Try
