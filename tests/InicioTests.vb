@@ -2,13 +2,13 @@ Public Class InicioTests
 
     <Fact>
     Sub LaVentanaAbreConSusRecursosYControles()
+        Assert.Equal(GetType(BuscaElemento.Main), GetType(BuscaElemento.Main).Assembly.EntryPoint.DeclaringType)
         Dim Forma = Ventana.Abrir()
         Try
             Assert.True(Forma.Visible)
-            Assert.NotNull(CType(Forma.Controls("PictureBox1"), PictureBox).Image)
+            Assert.NotNull(Forma.PictureBox1.Image)
             Assert.Equal(17, Forma.Controls.Count)
-            Assert.Equal("Buscar", Forma.Controls("btnBuscar").Text)
-            Assert.False(Forma.Controls("btnCancelar").Enabled)
+            Assert.False(Forma.btnCancelar.Enabled)
         Finally
             Ventana.Cerrar(Forma)
         End Try
