@@ -109,7 +109,7 @@ Public Class BusquedaTests
 
     <Fact>
     Sub UnPuertoCerradoTerminaSinEntradas()
-        Dim Forma = Ventana.Abrir("Data Source=127.0.0.1," & Ventana.PuertoLibre() & ";Initial Catalog=bd;User ID=user;Password=pwd;Connect Timeout=2")
+        Dim Forma = Ventana.Abrir(Ventana.Cadena(Ventana.PuertoLibre()) & ";Connect Timeout=2")
         Try
             Busca(Forma, "an")
             Assert.Empty(Entradas(Forma))

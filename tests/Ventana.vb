@@ -80,6 +80,10 @@ Module Ventana
                 Thread.Sleep(50)
             End Try
         Loop
+        Return Cadena(Puerto)
+    End Function
+
+    Function Cadena(ByVal Puerto As Integer) As String
         Return "Data Source=127.0.0.1," & Puerto & ";Initial Catalog=bd;User ID=user;Password=pwd"
     End Function
 
