@@ -100,8 +100,8 @@ Public Class BusquedaTests
         Dim Forma = Ventana.Abrir(Conexion.Value)
         Try
             Busca(Forma, "")
-            Assert.Equal({"bd.dbo.clientes.id", "bd.dbo.clientes.nombre", "bd.dbo.clientes.ciudad", "bd.dbo.proveedores.id", "bd.dbo.proveedores.contacto",
-                          "bd.dbo.productos.id", "bd.dbo.productos.precio", "bd.dbo.vista_clientes.nombre"}, Entradas(Forma))
+            Assert.Equal({"bd.dbo.clientes.id", "bd.dbo.clientes.nombre", "bd.dbo.clientes.ciudad", "bd.dbo.productos.id", "bd.dbo.productos.precio",
+                          "bd.dbo.proveedores.id", "bd.dbo.proveedores.contacto", "bd.dbo.vista_clientes.nombre"}, Entradas(Forma))
         Finally
             Ventana.Cerrar(Forma)
         End Try

@@ -102,21 +102,29 @@ Public Module Program
         Using Cm As New SqliteCommand(Db)
             Cm.Parameters.AddWithValue("@Catalogo", Catalogo)
             If Texto.StartsWith("sp_tables", StringComparison.OrdinalIgnoreCase) Then
-                ' Tables and views whose type stands quoted in @table_type; SQLite's own tables left out.
-                Cm.CommandText = "SELECT @Catalogo AS TABLE_QUALIFIER, 'dbo' AS TABLE_OWNER, name AS TABLE_NAME, upper(type) AS TABLE_TYPE, NULL AS REMARKS " &
-                    "FROM sqlite_master WHERE type IN ('table', 'view') AND name NOT LIKE 'sqlite\_%' ESCAPE '\' " &
-                    "AND instr(upper(@Pedido), '''' || upper(type) || '''') > 0 ORDER BY rowid"
+                ' Tables and views of every schema (main stands as dbo) whose type stands quoted in
+                ' @table_type, in SQL Server's order; SQLite's own tables left out.
+                Cm.CommandText = "SELECT @Catalogo AS TABLE_QUALIFIER, CASE schema WHEN 'main' THEN 'dbo' ELSE schema END AS TABLE_OWNER, " &
+                    "name AS TABLE_NAME, upper(type) AS TABLE_TYPE, NULL AS REMARKS " &
+                    "FROM pragma_table_list WHERE schema <> 'temp' AND type IN ('table', 'view') AND name NOT LIKE 'sqlite\_%' ESCAPE '\' " &
+                    "AND instr(upper(@Pedido), '''' || upper(type) || '''') > 0 ORDER BY TABLE_TYPE, TABLE_OWNER, TABLE_NAME"
                 Cm.Parameters.AddWithValue("@Pedido", Texto)
             ElseIf Texto.StartsWith("sp_columns", StringComparison.OrdinalIgnoreCase) Then
-                Dim Tabla As String = Texto.Substring(10).Trim()
-                If Tabla.StartsWith("[") Then Tabla = Tabla.Substring(1, Tabla.Length - 2).Replace("]]", "]")
-                Cm.CommandText = "SELECT @Catalogo AS TABLE_QUALIFIER, 'dbo' AS TABLE_OWNER, @Tabla AS TABLE_NAME, name AS COLUMN_NAME " &
-                    "FROM pragma_table_info(@Tabla) ORDER BY cid"
-                Cm.Parameters.AddWithValue("@Tabla", Tabla)
+                ' Table name, then owner (dbo when left out), each bare or bracketed.
+                Dim Nombres As New List(Of String)({"", "dbo"})
+                Dim n As Integer = 0
+                For Each M As Match In Regex.Matches(Texto.Substring(10), "\[((?:[^\]]|\]\])*)\]|[^\s,]+")
+                    Nombres(n) = If(M.Groups(1).Success, M.Groups(1).Value.Replace("]]", "]"), M.Value)
+                    n += 1
+                Next
+                Cm.CommandText = "SELECT @Catalogo AS TABLE_QUALIFIER, @Propietario AS TABLE_OWNER, @Tabla AS TABLE_NAME, name AS COLUMN_NAME " &
+                    "FROM pragma_table_info(@Tabla, CASE @Propietario WHEN 'dbo' THEN 'main' ELSE @Propietario END) ORDER BY cid"
+                Cm.Parameters.AddWithValue("@Tabla", Nombres(0))
+                Cm.Parameters.AddWithValue("@Propietario", Nombres(1))
             Else
-                ' A catalog.owner.table name is read as the table alone.
+                ' A catalog.owner.table name is read as owner.table, and the owner dbo as SQLite's main.
                 Dim Parte As String = "(\[[^\]]*\]|\w+)"
-                Cm.CommandText = Regex.Replace(Texto, Parte & "\." & Parte & "\." & Parte, "$3")
+                Cm.CommandText = Regex.Replace(Regex.Replace(Texto, Parte & "\." & Parte & "\." & Parte, "$2.$3"), "(\[dbo\]|\bdbo)\.", "main.", RegexOptions.IgnoreCase)
                 For Each P As KeyValuePair(Of String, String) In Parametros
                     Cm.Parameters.AddWithValue(P.Key, P.Value)
                 Next
@@ -154,13 +162,14 @@ Public Module Program
                     End Using
                 End SyncLock
             Catch ex As Exception
-                ' ERROR with SQLite's message, then DONE with the error bit.
+                ' ERROR with SQLite's message on one line, then DONE with the error bit.
                 W.BaseStream.SetLength(0)
                 Dim Pos As Long = AbreToken(W, &HAA)
                 W.Write(50000)
                 W.Write(New Byte() {1, 16})
-                W.Write(CUShort(ex.Message.Length))
-                W.Write(Encoding.Unicode.GetBytes(ex.Message))
+                Dim Mensaje As String = ex.Message.Replace(vbCr, "").Replace(vbLf, ": ")
+                W.Write(CUShort(Mensaje.Length))
+                W.Write(Encoding.Unicode.GetBytes(Mensaje))
                 BVarchar(W, "SqlServer")
                 BVarchar(W, "")
                 W.Write(1)
