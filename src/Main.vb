@@ -85,6 +85,7 @@ Public Class Main
 
     Private Sub BackgroundWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker.RunWorkerCompleted
 
+        If e.Error IsNot Nothing Then EditaTexto(txtResultado, True, e.Error.Message & ".......")
         EditaTexto(txtResultado, True, "Operación Terminada.......")
         HabilitaBusqueda(btnBuscar, True, "Buscar")
         HabilitaBusqueda(btnCancelar, False, "Cancelar")
@@ -157,10 +158,10 @@ Public Class Main
             Next
 
             ' Gives 100 whenever at least one table or view was listed.
-            BackgroundWorker.ReportProgress(CInt((DataSetConsulta.Rows.Count / (DataSetConsulta.Rows.Count / 100))))
+            If DataSetConsulta.Rows.Count > 0 Then BackgroundWorker.ReportProgress(CInt((DataSetConsulta.Rows.Count / (DataSetConsulta.Rows.Count / 100))))
 
         Catch unaEx As Exception
-
+            EditaTexto(txtResultado, True, unaEx.Message & ".......")
         End Try
 
     End Sub
@@ -260,7 +261,7 @@ Public Class Main
             Adaptador = Nothing
 
         Catch ex As Exception
-
+            EditaTexto(txtResultado, False, ex.Message)
         End Try
 
     End Sub

@@ -108,25 +108,45 @@ Public Class BusquedaTests
     End Sub
 
     <Fact>
-    Sub UnPuertoCerradoTerminaSinEntradas()
+    Sub UnaConexionFallidaTerminaSinEntradasYConSuError()
         Dim Forma = Ventana.Abrir(Ventana.Cadena(Ventana.PuertoLibre()) & ";Connect Timeout=2")
         Try
             Busca(Forma, "an")
             Assert.Empty(Entradas(Forma))
+            Assert.Matches("(?s)^Ejecutando\.\.\..+Operación Terminada\.+$", Forma.txtResultado.Text)
             Terminada(Forma)
+            ' A connection string that doesn't parse.
+            Ventana.EnVentana(Forma, Sub() Forma.txtConnectionString.Text = "no es una cadena")
+            Busca(Forma, "an")
+            Assert.Matches("(?s)^Ejecutando\.\.\..+Operación Terminada\.+$", Forma.txtResultado.Text)
         Finally
             Ventana.Cerrar(Forma)
         End Try
     End Sub
 
     <Fact>
-    Sub UnaQueryInvalidaDejaLaGrillaComoEstaba()
+    Sub UnaBaseSinTablasTerminaSinError()
+        Dim Script As String = Path.GetTempFileName()
+        File.WriteAllText(Script, "-- No tables.")
+        Dim Forma = Ventana.Abrir(Ventana.Sustituto(Script))
+        Try
+            Busca(Forma, "an")
+            Assert.Equal("Ejecutando...Operación Terminada.......", Forma.txtResultado.Text)
+        Finally
+            Ventana.Cerrar(Forma)
+            File.Delete(Script)
+        End Try
+    End Sub
+
+    <Fact>
+    Sub UnaQueryInvalidaDejaLaGrillaComoEstabaYMuestraSuError()
         Dim Forma = Ventana.Abrir(Conexion.Value)
         Try
             Ejecuta(Forma, "SELECT * FROM clientes")
             Dim Antes As Object = Forma.dgv.DataSource
             Ejecuta(Forma, "SELECT * FROM no_existe")
             Assert.Same(Antes, Forma.dgv.DataSource)
+            Assert.Contains("no_existe", Forma.txtResultado.Text)
             Assert.True(Forma.btnQuery.Enabled)
         Finally
             Ventana.Cerrar(Forma)
