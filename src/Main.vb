@@ -71,8 +71,8 @@ Public Class Main
     End Sub
     Private Sub btnBuscar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBuscar.Click
 
-        ' RecorreTablas disables this button as soon as the work starts.
-        BackgroundWorker.RunWorkerAsync()
+        ' RecorreTablas disables this button once the work starts; a click before that finds the worker busy.
+        If Not BackgroundWorker.IsBusy Then BackgroundWorker.RunWorkerAsync()
 
     End Sub
 
@@ -150,8 +150,8 @@ Public Class Main
                     ' Percent of tables already handed to BuscaEnTabla. For example, 50 rows at
                     ' unaF = 10 gives 10 / (50 / 100) = 20.
                     BackgroundWorker.ReportProgress(CInt((unaF / (DataSetConsulta.Rows.Count / 100))))
-                    ' Field 2 of the sp_tables result is the table or view name.
-                    BuscaEnTabla(row(2).ToString)
+                    ' Fields 1 and 2 of the sp_tables result are the owner and the table or view name.
+                    BuscaEnTabla(row(1).ToString, row(2).ToString)
                     unaF = unaF + 1
                 End If
 
@@ -174,9 +174,9 @@ Public Class Main
 
     End Function
 
-    Private Sub BuscaEnTabla(ByVal Tabla As String)
+    Private Sub BuscaEnTabla(ByVal Propietario As String, ByVal Tabla As String)
 
-        Dim SqlStmt As String = " sp_columns " & Delimita(Tabla)
+        Dim SqlStmt As String = " sp_columns " & Delimita(Tabla) & ", " & Delimita(Propietario)
         Dim SQLAdapter As New SqlDataAdapter(SqlStmt, txtConnectionString.Text)
         Dim DataSetConsulta As New DataTable("Columnas")
 
@@ -189,13 +189,13 @@ Public Class Main
             '//DataSet Cargado con la consulta
             For Each row In DataSetConsulta.Rows
 
+                Dim cn As New SqlConnection(txtConnectionString.Text)
                 Try
-                    SqlStmt = " SELECT * FROM " & Delimita(Tabla) & " WHERE " & Delimita(row(3).ToString) & " LIKE @Busqueda "
+                    SqlStmt = " SELECT * FROM " & Delimita(Propietario) & "." & Delimita(Tabla) & " WHERE " & Delimita(row(3).ToString) & " LIKE @Busqueda "
                     Dim cm As New SqlCommand(SqlStmt)
                     ' The value goes in as a parameter, wrapped in % so it matches anywhere in the
                     ' column. An empty search gives "%%", which matches every non-null value.
                     cm.Parameters.AddWithValue("@Busqueda", "%" & txtBusqueda.Text & "%")
-                    Dim cn As New SqlConnection(txtConnectionString.Text)
                     cm.Connection = cn
                     cm.Connection.Open()
                     Dim dr As SqlDataReader = cm.ExecuteReader()
@@ -211,6 +211,7 @@ Public Class Main
                     cm = Nothing
                     dr = Nothing
                 Catch uvEx As Exception
+                    cn.Close()
                 End Try
 
 
@@ -226,15 +227,17 @@ Public Class Main
 
     Private Sub btnQuery_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnQuery.Click
 
-        BackgroundWorkerSQL.RunWorkerAsync()
+        If Not BackgroundWorkerSQL.IsBusy Then BackgroundWorkerSQL.RunWorkerAsync()
 
     End Sub
 
     Private Sub chkLista_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkLista.SelectedIndexChanged
 
         Dim Item As String = chkLista.SelectedItem
+        ' Clearing the list for a new search raises this event with nothing picked.
+        If Item Is Nothing Then Exit Sub
         Dim arr As String() = Item.Split(".")
-        txtquery.Text = "SELECT * FROM " & arr(0) & "." & arr(1) & "." & arr(2) & " WHERE " & arr(3) & " LIKE '%" & txtBusqueda.Text & "%' "
+        txtquery.Text = "SELECT * FROM " & Delimita(arr(0)) & "." & Delimita(arr(1)) & "." & Delimita(arr(2)) & " WHERE " & Delimita(arr(3)) & " LIKE '%" & txtBusqueda.Text.Replace("'", "''") & "%' "
 
     End Sub
     Private Sub BackgroundWorkerSQL_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorkerSQL.DoWork

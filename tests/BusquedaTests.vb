@@ -37,7 +37,7 @@ Public Class BusquedaTests
         Dim Forma = Ventana.Abrir(Conexion.Value)
         Try
             Busca(Forma, "an")
-            Assert.Equal({"bd.dbo.clientes.nombre", "bd.dbo.proveedores.contacto", "bd.dbo.vista_clientes.nombre"}, Entradas(Forma))
+            Assert.Equal({"bd.dbo.clientes.nombre", "bd.dbo.proveedores.contacto", "bd.ventas.facturas.cliente", "bd.dbo.vista_clientes.nombre"}, Entradas(Forma))
             Assert.Equal(100, Forma.ProgressBar.Value)
             Terminada(Forma)
         Finally
@@ -74,7 +74,7 @@ Public Class BusquedaTests
         Try
             Busca(Forma, "an")
             Ventana.EnVentana(Forma, Sub() Forma.chkLista.SelectedIndex = 1)
-            Assert.Equal("SELECT * FROM bd.dbo.proveedores WHERE contacto LIKE '%an%' ", Forma.txtquery.Text)
+            Assert.Equal("SELECT * FROM [bd].[dbo].[proveedores] WHERE [contacto] LIKE '%an%' ", Forma.txtquery.Text)
         Finally
             Ventana.Cerrar(Forma)
         End Try
@@ -101,7 +101,8 @@ Public Class BusquedaTests
         Try
             Busca(Forma, "")
             Assert.Equal({"bd.dbo.clientes.id", "bd.dbo.clientes.nombre", "bd.dbo.clientes.ciudad", "bd.dbo.productos.id", "bd.dbo.productos.precio",
-                          "bd.dbo.proveedores.id", "bd.dbo.proveedores.contacto", "bd.dbo.vista_clientes.nombre"}, Entradas(Forma))
+                          "bd.dbo.proveedores.id", "bd.dbo.proveedores.contacto", "bd.ventas.facturas.id", "bd.ventas.facturas.cliente",
+                          "bd.dbo.vista_clientes.nombre"}, Entradas(Forma))
         Finally
             Ventana.Cerrar(Forma)
         End Try

@@ -5,3 +5,6 @@ INSERT INTO proveedores VALUES (1, 'Mariana');
 CREATE TABLE productos (id INTEGER, precio REAL);
 INSERT INTO productos VALUES (1, 9.5);
 CREATE VIEW vista_clientes AS SELECT nombre FROM clientes;
+ATTACH ':memory:' AS ventas;
+CREATE TABLE ventas.facturas (id INTEGER, cliente TEXT);
+INSERT INTO ventas.facturas VALUES (1, 'Juana');
