@@ -47,13 +47,11 @@ Public Class BusquedaTests
 
     <Fact>
     Sub CancelarDetieneLaBusqueda()
-        Dim Script As String = Path.GetTempFileName()
         Dim Texto As New Text.StringBuilder
         For i As Integer = 1 To 1000
             Texto.AppendLine("CREATE TABLE t" & i & " (c TEXT); INSERT INTO t" & i & " VALUES ('x');")
         Next
-        File.WriteAllText(Script, Texto.ToString())
-        Dim Forma = Ventana.Abrir(Ventana.Sustituto(Script))
+        Dim Forma = Ventana.Abrir(Ventana.SustitutoCon(Texto.ToString()))
         Try
             Pulsa(Forma, Forma.txtBusqueda, "x", Forma.btnBuscar)
             Ventana.Espera(Forma, Function() Forma.chkLista.Items.Count > 0)
@@ -64,7 +62,6 @@ Public Class BusquedaTests
             Assert.InRange(Forma.chkLista.Items.Count, 1, 999)
         Finally
             Ventana.Cerrar(Forma)
-            File.Delete(Script)
         End Try
     End Sub
 
@@ -127,15 +124,12 @@ Public Class BusquedaTests
 
     <Fact>
     Sub UnaBaseSinTablasTerminaSinError()
-        Dim Script As String = Path.GetTempFileName()
-        File.WriteAllText(Script, "-- No tables.")
-        Dim Forma = Ventana.Abrir(Ventana.Sustituto(Script))
+        Dim Forma = Ventana.Abrir(Ventana.SustitutoCon("-- No tables."))
         Try
             Busca(Forma, "an")
             Assert.Equal("Ejecutando...Operación Terminada.......", Forma.txtResultado.Text)
         Finally
             Ventana.Cerrar(Forma)
-            File.Delete(Script)
         End Try
     End Sub
 

@@ -83,6 +83,17 @@ Module Ventana
         Return Cadena(Puerto)
     End Function
 
+    ' Starts the stand-in with a script of the given text, which it reads before it listens.
+    Function SustitutoCon(ByVal Texto As String) As String
+        Dim Script As String = Path.GetTempFileName()
+        File.WriteAllText(Script, Texto)
+        Try
+            Return Sustituto(Script)
+        Finally
+            File.Delete(Script)
+        End Try
+    End Function
+
     Function Cadena(ByVal Puerto As Integer) As String
         Return "Data Source=127.0.0.1," & Puerto & ";Initial Catalog=bd;User ID=user;Password=pwd"
     End Function
