@@ -35,7 +35,7 @@ Partial Class Main
         Me.ProgressBar = New System.Windows.Forms.ProgressBar
         Me.btnCancelar = New System.Windows.Forms.Button
         Me.valPercent = New System.Windows.Forms.Label
-        Me.chkLista = New System.Windows.Forms.ListBox
+        Me.lstColumnas = New System.Windows.Forms.ListBox
         Me.ProgressBarSQL = New System.Windows.Forms.ProgressBar
         Me.BackgroundWorkerSQL = New System.ComponentModel.BackgroundWorker
         Me.PictureBox1 = New System.Windows.Forms.PictureBox
@@ -172,17 +172,17 @@ Partial Class Main
         Me.valPercent.Size = New System.Drawing.Size(34, 13)
         Me.valPercent.TabIndex = 15
         '
-        'chkLista
+        'lstColumnas
         '
-        Me.chkLista.BackColor = System.Drawing.Color.White
-        Me.chkLista.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.chkLista.ForeColor = System.Drawing.SystemColors.InactiveCaption
-        Me.chkLista.FormattingEnabled = True
-        Me.chkLista.HorizontalScrollbar = True
-        Me.chkLista.Location = New System.Drawing.Point(402, 57)
-        Me.chkLista.Name = "chkLista"
-        Me.chkLista.Size = New System.Drawing.Size(366, 121)
-        Me.chkLista.TabIndex = 17
+        Me.lstColumnas.BackColor = System.Drawing.Color.White
+        Me.lstColumnas.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lstColumnas.ForeColor = System.Drawing.SystemColors.InactiveCaption
+        Me.lstColumnas.FormattingEnabled = True
+        Me.lstColumnas.HorizontalScrollbar = True
+        Me.lstColumnas.Location = New System.Drawing.Point(402, 57)
+        Me.lstColumnas.Name = "lstColumnas"
+        Me.lstColumnas.Size = New System.Drawing.Size(366, 121)
+        Me.lstColumnas.TabIndex = 17
         '
         'ProgressBarSQL
         '
@@ -211,7 +211,7 @@ Partial Class Main
         Me.ClientSize = New System.Drawing.Size(787, 445)
         Me.Controls.Add(Me.PictureBox1)
         Me.Controls.Add(Me.ProgressBarSQL)
-        Me.Controls.Add(Me.chkLista)
+        Me.Controls.Add(Me.lstColumnas)
         Me.Controls.Add(Me.valPercent)
         Me.Controls.Add(Me.btnCancelar)
         Me.Controls.Add(Me.ProgressBar)
@@ -253,7 +253,7 @@ Partial Class Main
     Friend WithEvents ProgressBar As System.Windows.Forms.ProgressBar
     Friend WithEvents btnCancelar As System.Windows.Forms.Button
     Friend WithEvents valPercent As System.Windows.Forms.Label
-    Friend WithEvents chkLista As System.Windows.Forms.ListBox
+    Friend WithEvents lstColumnas As System.Windows.Forms.ListBox
     Friend WithEvents ProgressBarSQL As System.Windows.Forms.ProgressBar
     Friend WithEvents BackgroundWorkerSQL As System.ComponentModel.BackgroundWorker
     Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox

@@ -42,15 +42,15 @@ Public Class Main
     Public Delegate Sub ItemCallback(ByVal Limpia As Boolean, ByVal Texto As String)
     Private Sub Item(ByVal Limpia As Boolean, ByVal Texto As String)
 
-        If chkLista.InvokeRequired Then
+        If lstColumnas.InvokeRequired Then
             Dim S As New ItemCallback(AddressOf Item)
             Me.Invoke(S, New Object() {Limpia, Texto})
         Else
 
             If Limpia = False Then
-                chkLista.Items.Add(Texto)
+                lstColumnas.Items.Add(Texto)
             ElseIf Limpia = True Then
-                chkLista.Items.Clear()
+                lstColumnas.Items.Clear()
             Else
             End If
 
@@ -203,7 +203,7 @@ Public Class Main
                     ' One matching row is enough to list the column. Rows are never read.
                     If dr.HasRows = True Then
                         ' The entry is database.owner.table.column, taken from the first four
-                        ' sp_columns fields. chkLista_SelectedIndexChanged splits it at "." and
+                        ' sp_columns fields. lstColumnas_SelectedIndexChanged splits it at "." and
                         ' expects these four parts in this order.
                         Item(False, row(0).ToString & "." & row(1).ToString & "." & row(2).ToString & "." & row(3).ToString)
                     End If
@@ -231,9 +231,9 @@ Public Class Main
 
     End Sub
 
-    Private Sub chkLista_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkLista.SelectedIndexChanged
+    Private Sub lstColumnas_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstColumnas.SelectedIndexChanged
 
-        Dim Item As String = chkLista.SelectedItem
+        Dim Item As String = lstColumnas.SelectedItem
         ' Clearing the list for a new search raises this event with nothing picked.
         If Item Is Nothing Then Exit Sub
         Dim arr As String() = Item.Split(".")

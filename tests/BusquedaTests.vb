@@ -3,7 +3,7 @@ Public Class BusquedaTests
     Private Shared ReadOnly Conexion As New Lazy(Of String)(Function() Ventana.Sustituto("prueba.sql"))
 
     Private Shared Function Entradas(ByVal Forma As BuscaElemento.Main) As String()
-        Return Forma.chkLista.Items.Cast(Of String)().ToArray()
+        Return Forma.lstColumnas.Items.Cast(Of String)().ToArray()
     End Function
 
     ' Types the text into the box and presses the button; with a worker, waits for it to end.
@@ -54,12 +54,12 @@ Public Class BusquedaTests
         Dim Forma = Ventana.Abrir(Ventana.SustitutoCon(Texto.ToString()))
         Try
             Pulsa(Forma, Forma.txtBusqueda, "x", Forma.btnBuscar)
-            Ventana.Espera(Forma, Function() Forma.chkLista.Items.Count > 0)
+            Ventana.Espera(Forma, Function() Forma.lstColumnas.Items.Count > 0)
             Ventana.EnVentana(Forma, Sub() Forma.btnCancelar.PerformClick())
             Ventana.Espera(Forma, Function() Not Forma.BackgroundWorker.IsBusy)
             Assert.Contains("Operación Cancelada.......", Forma.txtResultado.Text)
             Assert.True(Forma.btnBuscar.Enabled)
-            Assert.InRange(Forma.chkLista.Items.Count, 1, 999)
+            Assert.InRange(Forma.lstColumnas.Items.Count, 1, 999)
         Finally
             Ventana.Cerrar(Forma)
         End Try
@@ -70,7 +70,7 @@ Public Class BusquedaTests
         Dim Forma = Ventana.Abrir(Conexion.Value)
         Try
             Busca(Forma, "an")
-            Ventana.EnVentana(Forma, Sub() Forma.chkLista.SelectedIndex = 1)
+            Ventana.EnVentana(Forma, Sub() Forma.lstColumnas.SelectedIndex = 1)
             Assert.Equal("SELECT * FROM [bd].[dbo].[proveedores] WHERE [contacto] LIKE '%an%' ", Forma.txtquery.Text)
         Finally
             Ventana.Cerrar(Forma)
