@@ -131,37 +131,37 @@ Public Class Main
         ' Both base tables and views are listed.
         Dim SqlStmt As String = " sp_tables @table_type = ""'TABLE','VIEW'"""
         Dim SQLAdapter As New SqlDataAdapter(SqlStmt, txtConnectionString.Text)
-        Dim DataSetConsulta As New DataTable("Tablas")
+        Dim Tablas As New DataTable("Tablas")
 
         Try
 
-            SQLAdapter.Fill(DataSetConsulta)
+            SQLAdapter.Fill(Tablas)
 
             Dim row As System.Data.DataRow = Nothing
-            Dim unaF As Integer = 0
+            Dim Recorridas As Integer = 0
 
             '//DataSet Cargado con la consulta
-            For Each row In DataSetConsulta.Rows
+            For Each row In Tablas.Rows
 
                 ' Checked once per table, before its columns are scanned.
                 If BackgroundWorker.CancellationPending = True Then
                     Exit Sub
                 Else
                     ' Percent of tables already handed to BuscaEnTabla. For example, 50 rows at
-                    ' unaF = 10 gives 10 / (50 / 100) = 20.
-                    BackgroundWorker.ReportProgress(CInt((unaF / (DataSetConsulta.Rows.Count / 100))))
+                    ' Recorridas = 10 gives 10 / (50 / 100) = 20.
+                    BackgroundWorker.ReportProgress(CInt((Recorridas / (Tablas.Rows.Count / 100))))
                     ' Fields 1 and 2 of the sp_tables result are the owner and the table or view name.
                     BuscaEnTabla(row(1).ToString, row(2).ToString)
-                    unaF = unaF + 1
+                    Recorridas = Recorridas + 1
                 End If
 
             Next
 
             ' Gives 100 whenever at least one table or view was listed.
-            If DataSetConsulta.Rows.Count > 0 Then BackgroundWorker.ReportProgress(CInt((DataSetConsulta.Rows.Count / (DataSetConsulta.Rows.Count / 100))))
+            If Tablas.Rows.Count > 0 Then BackgroundWorker.ReportProgress(CInt((Tablas.Rows.Count / (Tablas.Rows.Count / 100))))
 
-        Catch unaEx As Exception
-            EditaTexto(txtResultado, True, unaEx.Message & ".......")
+        Catch ex As Exception
+            EditaTexto(txtResultado, True, ex.Message & ".......")
         End Try
 
     End Sub
@@ -178,16 +178,16 @@ Public Class Main
 
         Dim SqlStmt As String = " sp_columns " & Delimita(Tabla) & ", " & Delimita(Propietario)
         Dim SQLAdapter As New SqlDataAdapter(SqlStmt, txtConnectionString.Text)
-        Dim DataSetConsulta As New DataTable("Columnas")
+        Dim Columnas As New DataTable("Columnas")
 
         Try
 
-            SQLAdapter.Fill(DataSetConsulta)
+            SQLAdapter.Fill(Columnas)
 
             Dim row As System.Data.DataRow = Nothing
 
             '//DataSet Cargado con la consulta
-            For Each row In DataSetConsulta.Rows
+            For Each row In Columnas.Rows
 
                 Dim cn As New SqlConnection(txtConnectionString.Text)
                 Try
@@ -210,7 +210,7 @@ Public Class Main
                     cm.Connection.Close()
                     cm = Nothing
                     dr = Nothing
-                Catch uvEx As Exception
+                Catch ex As Exception
                     cn.Close()
                 End Try
 
@@ -219,7 +219,7 @@ Public Class Main
 
             Exit Sub
 
-        Catch unaEx As Exception
+        Catch ex As Exception
 
         End Try
 
