@@ -12,9 +12,8 @@ Public Class Main
         Else
             If Concatena = False Then
                 Objeto.Text = Texto
-            ElseIf Concatena = True Then
-                Objeto.Text += Texto
             Else
+                Objeto.Text += Texto
             End If
         End If
     End Sub
@@ -49,9 +48,8 @@ Public Class Main
 
             If Limpia = False Then
                 lstColumnas.Items.Add(Texto)
-            ElseIf Limpia = True Then
-                lstColumnas.Items.Clear()
             Else
+                lstColumnas.Items.Clear()
             End If
 
         End If
